@@ -28,8 +28,8 @@ Module MainModule
                         If Not IO.Directory.Exists(path & "\Old") Then
                             IO.Directory.CreateDirectory(path & "\Old")
                         End If
-                        If IO.File.Exists(path & "\RigControlSettings.xml") Then
-                            IO.File.Copy(path & "\RigControlSettings.xml", path & "\Old\RigControlSettings.xml", True)
+                        If IO.File.Exists(path & "\rigcontrolsettings.xml") Then
+                            IO.File.Copy(path & "\rigcontrolsettings.xml", path & "\Old\rigcontrolsettings.xml", True)
                         End If
                         ConvertRigControlSettings(path)
                     End If
