@@ -1,17 +1,15 @@
-Imports System.Text.RegularExpressions
-
 Module MainModule
 
     Sub Main(ByVal args() As String)
         Dim userName As String = args(0)
         Dim userDir As String = Environment.GetFolderPath( _
                                     Environment.SpecialFolder.LocalApplicationData)
-        ' Splits at the user name: C:\Users\<name>\AppData\Local gives C:\Users\ and
-        ' \AppData\Local, the parts around each profile's folder name.
-        Dim parts As String() = Regex.Split(userDir, Environment.UserName())
+        ' Splits at the profile folder two levels up, whatever its name: C:\Users\<name>\AppData\Local
+        ' gives C:\Users\ and \AppData\Local, the parts around each profile's folder name.
+        Dim profile As IO.DirectoryInfo = New IO.DirectoryInfo(userDir).Parent.Parent
 
-        Dim folder As String = parts(0)
-        Dim dirPostPart As String = parts(1)
+        Dim folder As String = profile.Parent.FullName & IO.Path.DirectorySeparatorChar
+        Dim dirPostPart As String = userDir.Substring(profile.FullName.Length)
 
         Dim di As New IO.DirectoryInfo(folder)
         For Each subDir As IO.DirectoryInfo In di.GetDirectories

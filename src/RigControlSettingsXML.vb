@@ -200,10 +200,17 @@ Public Class RigControlSettingsXML
     End Property
 #End Region
     ''' <summary>
-    ''' Writes every field into the first row by column name. Each column must already exist in the
-    ''' loaded table, or the indexer throws.
+    ''' Writes every field into the first row by column name. A column that the loaded table lacks
+    ''' is added first, so that field's default is written too.
     ''' </summary>
     Public Sub Save()
+        For Each name As String In New String() {"comport", "baudrate", "databits", "stopbits", _
+                "parity", "setdtrhigh", "setrtshigh", "setrtshand", "pollinginterval", "radiotype", _
+                "icomaddress", "ultranarrow", "narrow", "wide", "rtty", "pttcat", "pttonrts", "pttondtr"}
+            If Not rigControl_ds.Tables(0).Columns.Contains(name) Then
+                rigControl_ds.Tables(0).Columns.Add(name)
+            End If
+        Next
         rigControl_ds.Tables(0).Rows(0)("comport") = m_comport
         rigControl_ds.Tables(0).Rows(0)("baudrate") = m_baudrate
         rigControl_ds.Tables(0).Rows(0)("databits") = m_databits

@@ -21,7 +21,8 @@ Public Class MainModuleTests
 
         Dim start As New ProcessStartInfo("mono", """" & GetType(RigControlSettingsXML).Assembly.Location & """ alice") With {
             .UseShellExecute = False}
-        start.EnvironmentVariables("USER") = "alice"
+        ' The running account's name differs from its profile folder's.
+        start.EnvironmentVariables("USER") = "asmith"
         start.EnvironmentVariables("XDG_DATA_HOME") = local("alice")
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using program As Process = Process.Start(start)

@@ -54,12 +54,13 @@ Public Class RigControlSettingsXMLTests
     End Sub
 
     <Fact>
-    Public Sub NewThrowsWithoutAFileAndSaveThrowsOnAMissingColumn()
+    Public Sub NewThrowsWithoutAFileAndSaveWritesAMissingColumnsDefault()
         Dim folder As String = NewFolder()
         Assert.ThrowsAny(Of IOException)(Function() New RigControlSettingsXML(folder))
         WriteSettings(folder, "rtty", Nothing)
         Dim rc As New RigControlSettingsXML(folder)
-        Assert.ThrowsAny(Of ArgumentException)(Sub() rc.Save())
+        rc.Save()
+        Assert.Equal("2210", ReadField(folder, "rtty"))
     End Sub
 
 End Class
