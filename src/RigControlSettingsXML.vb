@@ -220,7 +220,7 @@ Public Class RigControlSettingsXML
         rigControl_ds.Tables(0).Rows(0)("setdtrhigh") = m_setDTRHigh.ToString
         rigControl_ds.Tables(0).Rows(0)("setrtshigh") = m_setRTSHigh.ToString
         rigControl_ds.Tables(0).Rows(0)("setrtshand") = m_setRTSHand.ToString
-        rigControl_ds.Tables(0).Rows(0)("pollinginterval") = m_pollingInterval.ToString
+        rigControl_ds.Tables(0).Rows(0)("pollinginterval") = m_pollingInterval
         rigControl_ds.Tables(0).Rows(0)("radiotype") = m_radioType
         rigControl_ds.Tables(0).Rows(0)("icomaddress") = m_icomAddress
         rigControl_ds.Tables(0).Rows(0)("ultranarrow") = m_ultraNarrow
