@@ -42,10 +42,10 @@ Module MainModule
     ''' Overlays the Old backup's values onto the current file and saves it with its schema. Fields
     ''' missing from the backup take their defaults.
     ''' </summary>
-    Private Sub ConvertRigControlSettings(ByVal userDir As String)
-        Dim rcxml As New RigControlSettingsXML(userDir)
-        If IO.File.Exists(userDir & "\Old\rigcontrolsettings.xml") Then
-            Dim rcxmlOld As New RigControlSettingsXML(userDir & "\Old")
+    Private Sub ConvertRigControlSettings(ByVal settingsDir As String)
+        Dim rcxml As New RigControlSettingsXML(settingsDir)
+        If IO.File.Exists(settingsDir & "\Old\rigcontrolsettings.xml") Then
+            Dim rcxmlOld As New RigControlSettingsXML(settingsDir & "\Old")
             rcxml.BaudRate = rcxmlOld.BaudRate
             rcxml.ComPort = rcxmlOld.ComPort
             rcxml.DataBits = rcxmlOld.DataBits
